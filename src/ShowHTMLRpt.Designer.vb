@@ -1,0 +1,231 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ShowHTMLRpt
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ShowHTMLRpt))
+        Me.ToolStrip = New System.Windows.Forms.ToolStrip()
+        Me.cmdPrvw = New System.Windows.Forms.ToolStripButton()
+        Me.cmdPrnt = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.cmdXLS = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripSeparator4 = New System.Windows.Forms.ToolStripSeparator()
+        Me.cmdHTML = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripSeparator()
+        Me.cmdPDF = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripSeparator5 = New System.Windows.Forms.ToolStripSeparator()
+        Me.cmdDoc = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripSeparator6 = New System.Windows.Forms.ToolStripSeparator()
+        Me.cmdExt = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator()
+        Me.PanelAcct = New System.Windows.Forms.Panel()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser()
+        Me.PrintDocument1 = New System.Drawing.Printing.PrintDocument()
+        Me.PageSetupDialog1 = New System.Windows.Forms.PageSetupDialog()
+        Me.ToolStrip.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'ToolStrip
+        '
+        Me.ToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.cmdPrvw, Me.cmdPrnt, Me.ToolStripSeparator1, Me.cmdXLS, Me.ToolStripSeparator4, Me.cmdHTML, Me.ToolStripSeparator3, Me.cmdPDF, Me.ToolStripSeparator5, Me.cmdDoc, Me.ToolStripSeparator6, Me.cmdExt, Me.ToolStripSeparator2})
+        Me.ToolStrip.Location = New System.Drawing.Point(0, 0)
+        Me.ToolStrip.Name = "ToolStrip"
+        Me.ToolStrip.Size = New System.Drawing.Size(999, 38)
+        Me.ToolStrip.TabIndex = 312
+        Me.ToolStrip.TabStop = True
+        Me.ToolStrip.Text = "ToolStrip"
+        '
+        'cmdPrvw
+        '
+        Me.cmdPrvw.AutoSize = False
+        Me.cmdPrvw.Image = CType(resources.GetObject("cmdPrvw.Image"), System.Drawing.Image)
+        Me.cmdPrvw.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdPrvw.Name = "cmdPrvw"
+        Me.cmdPrvw.Size = New System.Drawing.Size(50, 33)
+        Me.cmdPrvw.Tag = "F01-07"
+        Me.cmdPrvw.Text = "Pre&view"
+        Me.cmdPrvw.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        '
+        'cmdPrnt
+        '
+        Me.cmdPrnt.AutoSize = False
+        Me.cmdPrnt.Image = CType(resources.GetObject("cmdPrnt.Image"), System.Drawing.Image)
+        Me.cmdPrnt.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdPrnt.Name = "cmdPrnt"
+        Me.cmdPrnt.Size = New System.Drawing.Size(40, 33)
+        Me.cmdPrnt.Tag = "F01-08"
+        Me.cmdPrnt.Text = "&Print"
+        Me.cmdPrnt.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        '
+        'ToolStripSeparator1
+        '
+        Me.ToolStripSeparator1.Name = "ToolStripSeparator1"
+        Me.ToolStripSeparator1.Size = New System.Drawing.Size(6, 38)
+        '
+        'cmdXLS
+        '
+        Me.cmdXLS.AutoSize = False
+        Me.cmdXLS.Image = CType(resources.GetObject("cmdXLS.Image"), System.Drawing.Image)
+        Me.cmdXLS.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdXLS.Name = "cmdXLS"
+        Me.cmdXLS.Size = New System.Drawing.Size(40, 35)
+        Me.cmdXLS.Tag = "F01-03"
+        Me.cmdXLS.Text = "X&LS"
+        Me.cmdXLS.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        '
+        'ToolStripSeparator4
+        '
+        Me.ToolStripSeparator4.Name = "ToolStripSeparator4"
+        Me.ToolStripSeparator4.Size = New System.Drawing.Size(6, 38)
+        '
+        'cmdHTML
+        '
+        Me.cmdHTML.Image = CType(resources.GetObject("cmdHTML.Image"), System.Drawing.Image)
+        Me.cmdHTML.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdHTML.Name = "cmdHTML"
+        Me.cmdHTML.Size = New System.Drawing.Size(43, 35)
+        Me.cmdHTML.Tag = "F01-03"
+        Me.cmdHTML.Text = "&HTML"
+        Me.cmdHTML.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        '
+        'ToolStripSeparator3
+        '
+        Me.ToolStripSeparator3.Name = "ToolStripSeparator3"
+        Me.ToolStripSeparator3.Size = New System.Drawing.Size(6, 38)
+        '
+        'cmdPDF
+        '
+        Me.cmdPDF.AutoSize = False
+        Me.cmdPDF.Image = CType(resources.GetObject("cmdPDF.Image"), System.Drawing.Image)
+        Me.cmdPDF.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdPDF.Name = "cmdPDF"
+        Me.cmdPDF.Size = New System.Drawing.Size(45, 35)
+        Me.cmdPDF.Tag = "F01-03"
+        Me.cmdPDF.Text = "P&DF"
+        Me.cmdPDF.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.cmdPDF.Visible = False
+        '
+        'ToolStripSeparator5
+        '
+        Me.ToolStripSeparator5.Name = "ToolStripSeparator5"
+        Me.ToolStripSeparator5.Size = New System.Drawing.Size(6, 38)
+        '
+        'cmdDoc
+        '
+        Me.cmdDoc.Image = CType(resources.GetObject("cmdDoc.Image"), System.Drawing.Image)
+        Me.cmdDoc.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdDoc.Name = "cmdDoc"
+        Me.cmdDoc.Size = New System.Drawing.Size(40, 35)
+        Me.cmdDoc.Tag = "F01-03"
+        Me.cmdDoc.Text = "Word"
+        Me.cmdDoc.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        '
+        'ToolStripSeparator6
+        '
+        Me.ToolStripSeparator6.Name = "ToolStripSeparator6"
+        Me.ToolStripSeparator6.Size = New System.Drawing.Size(6, 38)
+        '
+        'cmdExt
+        '
+        Me.cmdExt.AutoSize = False
+        Me.cmdExt.Image = CType(resources.GetObject("cmdExt.Image"), System.Drawing.Image)
+        Me.cmdExt.ImageTransparentColor = System.Drawing.Color.Black
+        Me.cmdExt.Name = "cmdExt"
+        Me.cmdExt.Size = New System.Drawing.Size(40, 33)
+        Me.cmdExt.Tag = "F01-03"
+        Me.cmdExt.Text = "&Close"
+        Me.cmdExt.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        '
+        'ToolStripSeparator2
+        '
+        Me.ToolStripSeparator2.Name = "ToolStripSeparator2"
+        Me.ToolStripSeparator2.Size = New System.Drawing.Size(6, 38)
+        '
+        'PanelAcct
+        '
+        Me.PanelAcct.BackColor = System.Drawing.Color.FromArgb(CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer))
+        Me.PanelAcct.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.PanelAcct.Dock = System.Windows.Forms.DockStyle.Top
+        Me.PanelAcct.Location = New System.Drawing.Point(0, 38)
+        Me.PanelAcct.Name = "PanelAcct"
+        Me.PanelAcct.Size = New System.Drawing.Size(999, 30)
+        Me.PanelAcct.TabIndex = 313
+        '
+        'Panel1
+        '
+        Me.Panel1.BackColor = System.Drawing.Color.FromArgb(CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer))
+        Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.Panel1.Location = New System.Drawing.Point(0, 499)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(999, 30)
+        Me.Panel1.TabIndex = 314
+        '
+        'WebBrowser1
+        '
+        Me.WebBrowser1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.WebBrowser1.Location = New System.Drawing.Point(0, 68)
+        Me.WebBrowser1.MinimumSize = New System.Drawing.Size(20, 20)
+        Me.WebBrowser1.Name = "WebBrowser1"
+        Me.WebBrowser1.Size = New System.Drawing.Size(999, 431)
+        Me.WebBrowser1.TabIndex = 315
+        '
+        'ShowHTMLRpt
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(999, 529)
+        Me.Controls.Add(Me.WebBrowser1)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.PanelAcct)
+        Me.Controls.Add(Me.ToolStrip)
+        Me.HelpButton = True
+        Me.Name = "ShowHTMLRpt"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "Report Preview"
+        Me.ToolStrip.ResumeLayout(False)
+        Me.ToolStrip.PerformLayout()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents ToolStrip As System.Windows.Forms.ToolStrip
+    Friend WithEvents cmdPrvw As System.Windows.Forms.ToolStripButton
+    Friend WithEvents cmdPrnt As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents cmdExt As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PanelAcct As System.Windows.Forms.Panel
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents PageSetupDialog1 As System.Windows.Forms.PageSetupDialog
+    Friend WithEvents cmdHTML As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents cmdXLS As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents cmdPDF As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents cmdDoc As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+End Class
