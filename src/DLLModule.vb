@@ -98,6 +98,13 @@ Module DLLModule
     Public sFindVochNo As String = ""
     Public sdashboardalow As Integer = 0
     Public srestrictedaccts As Integer = 0
+    Public MFTP_HostName_Docs As String, MFTP_UserName_Docs As String, MFTP_Password_Docs As String, MWeb_URL_Docs As String
+    Public MFTP_HostName_items As String, MFTP_UserName_items As String, MFTP_Password_items As String, MWeb_URL_Items As String
+
+    ' Set by the caller before FindWind is shown; sHelpSele and sHelpText carry the choice back.
+    Public sHelpSele As Boolean
+    Public sHelpText As String, sHelpCapt As String, sHelpRSet As String, sHelpRetuCol As String, sHelpCond1 As String, sHelpCond2 As String
+    Public sHelpQuery As String, sHelpQuery2 As String, sHelpOrder As String, sHelpColName As String
 
     Private mQuery As String = "", mErr As String = ""
 
@@ -344,6 +351,18 @@ Module DLLModule
         sYearTag = GetElement(s_formtag, "<YTAG>", "</YTAG>")
 
     End Sub
+
+    ''' <summary>
+    ''' The text between the start tag and the end tag that follows it; "" when either is missing.
+    ''' </summary>
+    Function GetElement(ByVal s_text As String, ByVal s_start As String, ByVal s_end As String) As String
+        Dim i_start As Integer = InStr(s_text, s_start)
+        If i_start <= 0 Then Return ""
+        i_start += Len(s_start)
+        Dim i_end As Integer = InStr(i_start, s_text, s_end)
+        If i_end <= 0 Then Return ""
+        Return Mid(s_text, i_start, i_end - i_start)
+    End Function
 
 
 End Module

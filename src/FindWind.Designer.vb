@@ -44,7 +44,7 @@ Partial Class FindWind
         Me.cmdCan.Name = "cmdCan"
         Me.cmdCan.Size = New System.Drawing.Size(56, 51)
         Me.cmdCan.TabIndex = 4
-        Me.cmdCan.Text = "&Cacnel"
+        Me.cmdCan.Text = "&Cancel"
         Me.cmdCan.TextAlign = System.Drawing.ContentAlignment.TopCenter
         Me.cmdCan.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
         Me.cmdCan.UseVisualStyleBackColor = True
