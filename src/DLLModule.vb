@@ -166,9 +166,9 @@ Module DLLModule
     Sub InitUser()
         Dim dt As DataTable
 
-        ' These fields are blanked first, so an unknown user id leaves them empty. sUserSetup is
-        ' set only when the row exists.
-        sUserpwd = "" : sUserName = "" : sUserType = "" : sDefaultModule = ""
+        ' These fields are blanked first, so an unknown user id leaves them empty and sUserSetup
+        ' at 0. sUserSetup is set only when the row exists.
+        sUserpwd = "" : sUserName = "" : sUserType = "" : sDefaultModule = "" : sUserSetup = 0
         sActReminder = 0 : sBranCons = 0
         sEditPeriod = 0 : sEditVochdate = 0
 
@@ -247,8 +247,8 @@ Module DLLModule
         sYearId = IIf(IsDBNull(dt.Rows(0)("Yearid")), "", dt.Rows(0)("Yearid"))
         ' The date is formatted as "yyyy/MM/dd" text and converted back to Date. The effect is to
         ' drop any time part.
-        sYearFrom = IIf(IsDBNull(dt.Rows(0)("yearfrom")), Format(Now, sDtQuery), Format(dt.Rows(0)("yearfrom"), sDtQuery))
-        sYearTo = IIf(IsDBNull(dt.Rows(0)("yearto")), Format(Now, sDtQuery), Format(dt.Rows(0)("yearto"), sDtQuery))
+        sYearFrom = If(IsDBNull(dt.Rows(0)("yearfrom")), Format(Now, sDtQuery), Format(dt.Rows(0)("yearfrom"), sDtQuery))
+        sYearTo = If(IsDBNull(dt.Rows(0)("yearto")), Format(Now, sDtQuery), Format(dt.Rows(0)("yearto"), sDtQuery))
         sYearTag = IIf(IsDBNull(dt.Rows(0)("yeartag")), "", dt.Rows(0)("yeartag"))
         ' sYearToExist is 1 only when yearto is both non-NULL and non-blank.
         If IsDBNull(dt.Rows(0)("yearto")) Then

@@ -16,7 +16,7 @@ Public Class FindWindTests
     <Fact>
     Sub Lists_the_rows_filters_as_you_type_and_OK_returns_the_return_column()
         Dim f As New FindWind, all As String() = Nothing, typed As String() = Nothing, quoted As String() = Nothing
-        ShowDialogWith(f,
+        WhileShown(Sub() f.ShowDialog(),
             Sub() all = Shown(f),
             Sub()
                 f.TextBox1.Text = "orth" : typed = Shown(f)
@@ -34,23 +34,23 @@ Public Class FindWindTests
     <Fact>
     Sub Enter_and_double_click_return_the_row_and_Cancel_and_Esc_return_nothing()
         Dim f As New FindWind
-        ShowDialogWith(f, Sub() Raise(f.DataGridView1, "OnCellDoubleClick", New DataGridViewCellEventArgs(1, 0)))
+        WhileShown(Sub() f.ShowDialog(), Sub() Raise(f.DataGridView1, "OnCellDoubleClick", New DataGridViewCellEventArgs(1, 0)))
         Assert.True(sHelpSele)
         Assert.Equal("1", sHelpText)
 
         f = New FindWind
-        ShowDialogWith(f, Sub() f.cmdCan.PerformClick())
+        WhileShown(Sub() f.ShowDialog(), Sub() f.cmdCan.PerformClick())
         Assert.False(sHelpSele)
         Assert.Equal("", sHelpText)
 
         sHelpSele = True : sHelpText = "x"
         f = New FindWind
-        ShowDialogWith(f, Sub() Raise(f.DataGridView1, "OnKeyDown", New KeyEventArgs(Keys.Escape)))
+        WhileShown(Sub() f.ShowDialog(), Sub() Raise(f.DataGridView1, "OnKeyDown", New KeyEventArgs(Keys.Escape)))
         Assert.False(sHelpSele)
         Assert.Equal("", sHelpText)
 
         f = New FindWind
-        ShowDialogWith(f, Sub() f.TextBox1.Text = "North", Sub() Raise(f.TextBox1, "OnKeyDown", New KeyEventArgs(Keys.Enter)))
+        WhileShown(Sub() f.ShowDialog(), Sub() f.TextBox1.Text = "North", Sub() Raise(f.TextBox1, "OnKeyDown", New KeyEventArgs(Keys.Enter)))
         Assert.True(sHelpSele)
         Assert.Equal("2", sHelpText)
     End Sub
@@ -58,7 +58,7 @@ Public Class FindWindTests
     <Fact>
     Sub Find_now_reads_the_rows_again()
         Dim f As New FindWind, after As String() = Nothing
-        ShowDialogWith(f,
+        WhileShown(Sub() f.ShowDialog(),
             Sub()
                 exec_sql("MYSQL", MyConn, "insert into adbranches values ('4','West')")
                 f.FindNow.PerformClick() : after = Shown(f)

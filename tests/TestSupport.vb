@@ -40,11 +40,11 @@ Module TestSupport
     End Function
 
     ''' <summary>
-    ''' Shows the form as a dialog and does each step in turn while it waits, as a user would. A step
+    ''' Runs show, which opens a dialog, and does each step in turn while it waits, as a user would. A step
     ''' that opens another dialog waits there, and the next step acts on that dialog. Once the steps
     ''' are done, whatever is still open is closed, so a form that fails to close fails its test.
     ''' </summary>
-    Sub ShowDialogWith(ByVal form As Form, ByVal ParamArray steps() As Action)
+    Sub WhileShown(ByVal show As Action, ByVal ParamArray steps() As Action)
         Dim queue As New Queue(Of Action)(steps)
         Dim failure As Exception = Nothing
         Using timer As New Timer With {.Interval = 100}
@@ -63,7 +63,7 @@ Module TestSupport
                                        End Try
                                    End Sub
             timer.Start()
-            form.ShowDialog()
+            show()
         End Using
         If failure IsNot Nothing Then Throw New Exception("A step failed", failure)
     End Sub
