@@ -9,7 +9,8 @@ Public Class FindWMSEntriesTests
               "insert into glaccts values ('C100','Customer Alpha',1),('C200','Beta Traders',1)",
               "insert into icitems values ('I1','Blue Widget','B1'),('I2','Red Gadget','B2')",
               "insert into icitembrands values ('B1','Acme'),('B2','Zenith')")
-        dsnCompType = "MSSQL" : dsnCompStr = SqlConn : sYearTag = "" : sFindAutoRefr = True
+        dsnCompType = "MSSQL" : dsnCompStr = SqlConn : InitSetup()
+        sYearTag = "" : sFindAutoRefr = True
         sFindVochType = "" : sFindVochNo = "" : sHelpText = "" : sHelpSele = False
     End Sub
 

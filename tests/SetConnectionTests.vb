@@ -37,7 +37,7 @@ Public Class SetConnectionTests
         Dim message As Form = Nothing
         WhileShown(Sub() SetConnection(), Sub()
                                               message = TopForm()
-                                              message.Controls.OfType(Of Button)().First().PerformClick()
+                                              ClickOn("OK")
                                           End Sub)
         Assert.NotNull(message)
         Assert.Equal(0, sConnSetup)

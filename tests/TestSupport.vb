@@ -46,25 +46,50 @@ Module TestSupport
     ''' </summary>
     Sub WhileShown(ByVal show As Action, ByVal ParamArray steps() As Action)
         Dim queue As New Queue(Of Action)(steps)
-        Dim failure As Exception = Nothing
-        Using timer As New Timer With {.Interval = 100}
-            AddHandler timer.Tick, Sub()
-                                       If queue.Count = 0 Then
-                                           timer.Stop()
-                                           For Each open As Form In Application.OpenForms.Cast(Of Form).Reverse().ToList()
-                                               open.Close()
-                                           Next
-                                           Return
-                                       End If
-                                       Try
-                                           queue.Dequeue()()
-                                       Catch ex As Exception
-                                           failure = ex : queue.Clear()
-                                       End Try
-                                   End Sub
-            timer.Start()
-            show()
-        End Using
+        Dim failure As Exception = Nothing, done As Boolean = False
+        Dim nextStep As Action = Nothing
+        nextStep = Sub()
+                       ' A timer does not tick again while its own Tick runs, so each step gets a new one.
+                       Dim timer As New Timer With {.Interval = 100}
+                       AddHandler timer.Tick, Sub()
+                                                  timer.Dispose()
+                                                  If done Then Return
+                                                  If queue.Count = 0 Then
+                                                      For Each open As Form In Application.OpenForms.Cast(Of Form).Reverse().ToList()
+                                                          open.Close()
+                                                      Next
+                                                      Return
+                                                  End If
+                                                  Dim act As Action = queue.Dequeue()
+                                                  nextStep()
+                                                  Try
+                                                      act()
+                                                  Catch ex As Exception
+                                                      failure = ex : queue.Clear()
+                                                  End Try
+                                              End Sub
+                       timer.Start()
+                   End Sub
+        nextStep()
+        show()
+        done = True
         If failure IsNot Nothing Then Throw New Exception("A step failed", failure)
+    End Sub
+
+    ''' <summary>Clicks the button of the dialog on top that shows this text.</summary>
+    Sub ClickOn(ByVal text As String)
+        TopForm().Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = text).PerformClick()
+    End Sub
+
+    ''' <summary>The text of the message box on top.</summary>
+    Function MessageText() As String
+        Dim box As Form = TopForm()
+        Return CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+    End Function
+
+    ''' <summary>Types the file name into the save dialog on top and saves.</summary>
+    Sub SaveAs(ByVal fileName As String)
+        TopForm().Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
+        ClickOn("Save")
     End Sub
 End Module
