@@ -241,7 +241,8 @@ Class TdsColumn
             If isNull Then w.Byte1(0) : Return
             Dim units As BigInteger = New BigInteger(Math.Round(CDec(value), Scale) * CDec(BigInteger.Pow(10, Scale)))
             Dim bytes(15) As Byte
-            Array.Copy(BigInteger.Abs(units).ToByteArray(), bytes, Math.Min(16, BigInteger.Abs(units).ToByteArray().Length))
+            Dim magnitude As Byte() = BigInteger.Abs(units).ToByteArray()
+            Array.Copy(magnitude, bytes, Math.Min(16, magnitude.Length))
             w.Byte1(17) : w.Byte1(CByte(If(units.Sign < 0, 0, 1))) : w.Bytes(bytes)
         ElseIf Kind Is GetType(Double) OrElse Kind Is GetType(Single) Then
             If isNull Then w.Byte1(0) : Return
