@@ -88,7 +88,8 @@ Module ADLink
             mstrPass &= "<ACCESS>" & sAccess & "</ACCESS>"
             mstrPass &= "<LINKDOC>" & sLinkDoc & "</LINKDOC>"
 
-            ' A blank or all-space DLL name leaves DLLExist False, so no plug-in is loaded.
+            ' A blank or all-space DLL name loads no plug-in and sets FrmExist, so the form named in
+            ' the menu row is opened instead.
             If sDLLName.Trim.Length > 0 Then
                 ' The plug-in must sit in the components folder under the startup path. A missing
                 ' file is skipped silently.
@@ -98,6 +99,8 @@ Module ADLink
                 Else
                     DLLExist = True
                 End If
+            Else
+                FrmExist = True
             End If
 
             If DLLExist = True Then
@@ -113,9 +116,11 @@ Module ADLink
                 xClsAs = Activator.CreateInstance(cName)
 
                 ' Late-bound call. MainClass needs a callform method taking the context string,
-                ' and its result needs a ShowDialog method. The dialog blocks until it is closed.
+                ' and its result needs a ShowDialog method. The dialog blocks until it is closed,
+                ' then the form is disposed.
                 xClass = xClsAs.callform(mstrPass)
                 xClass.Showdialog()
+                xClass.Dispose()
             Else
                 If FrmExist = True Then
                     Dim xFormName As String = sFormname
@@ -126,6 +131,7 @@ Module ADLink
 
                     xClass = CType(Activator.CreateInstance(newass), Form)
                     xClass.Showdialog()
+                    xClass.Dispose()
                     On Error GoTo 0
                 End If
             End If
@@ -208,6 +214,8 @@ Module ADLink
                 Else
                     DLLExist = True
                 End If
+            Else
+                FrmExist = True
             End If
 
             If DLLExist = True Then
@@ -221,6 +229,7 @@ Module ADLink
 
                 xClass = xClsAs.callform(mstrPass)
                 xClass.Showdialog()
+                xClass.Dispose()
             Else
                 If FrmExist = True Then
                     Dim xFormName As String = sFormname
@@ -229,6 +238,7 @@ Module ADLink
 
                     xClass = CType(Activator.CreateInstance(newass), Form)
                     xClass.Showdialog()
+                    xClass.Dispose()
                     On Error GoTo 0
                 End If
             End If

@@ -11,6 +11,7 @@ Public Class ADLinkTests
         Reset(DLLModuleTests.SessionRows.Concat({
             "insert into admenu values ('WMS',10,1,'WMS Preview',0,0,0,'MODGLUPDTRV_IXVOTIA','T','showhtmlrpt','PRV',0)",
             "insert into admenu values ('WMS',11,1,'Old Preview',0,0,0,'NOSUCHDLL','T','showhtmlrpt','OLD',0)",
+            "insert into admenu values ('WMS',12,1,'Own Preview',0,0,0,null,'T','showhtmlrpt','OWN',0)",
             "insert into adcompmodules values ('WMS')",
             "insert into aduserauth values ('ali',10,1,1,0,0,2,0),('bob',10,0,1,1,1,1,1)"}).ToArray())
         dsnCompType = "MYSQL" : dsnCompStr = MyConn : sCompCode = "C1" : sBranCode = "1" : sYearId = "2026"
@@ -39,6 +40,7 @@ Public Class ADLinkTests
         Dim session As Dictionary(Of String, Object) = Nothing
         Dim opened As Form = Open("ali", "A", Sub() ShowSource("WMS Preview", "DOC1"), session)
         Assert.Equal("ShowHTMLRpt", opened.GetType().Name)
+        Assert.True(opened.IsDisposed)
         Assert.Equal({"11111", "DOC1", "WMS Preview", "showhtmlrpt", "PRV", "Acme", "Ali"},
                      {"sAccess", "sLinkDoc", "sMenudesc", "sFormname", "sFormpara", "sCompName", "sUserName"}.Select(Function(k) CStr(session(k))))
     End Sub
@@ -48,7 +50,18 @@ Public Class ADLinkTests
         Dim session As Dictionary(Of String, Object) = Nothing
         Dim opened As Form = Open("ali", "O", Sub() ShowSourceDoc("PRV", "DOC2"), session)
         Assert.Equal("ShowHTMLRpt", opened.GetType().Name)
+        Assert.True(opened.IsDisposed)
         Assert.Equal({"10011", "DOC2", "WMS Preview"}, {"sAccess", "sLinkDoc", "sMenudesc"}.Select(Function(k) CStr(session(k))))
+    End Sub
+
+    <Fact>
+    Sub An_entry_without_a_DLL_opens_the_form_it_names()
+        Dim session As Dictionary(Of String, Object) = Nothing
+        For Each showIt As Action In {Sub() ShowSource("Own Preview", "D4"), Sub() ShowSourceDoc("OWN", "D5")}
+            Dim opened As Form = Open("ali", "A", showIt, session)
+            Assert.Equal("ShowHTMLRpt", opened.GetType().Name)
+            Assert.True(opened.IsDisposed)
+        Next
     End Sub
 
     <Fact>
