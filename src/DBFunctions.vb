@@ -134,7 +134,13 @@ Module DBFunctions
                 Dim mdb_dt As New DataTable("dtTable00")
                 ' A CommandTimeout of 0 lets the query run without a time limit.
                 mdb_ds.SelectCommand.CommandTimeout = 0
-                mdb_ds.Fill(mdb_dt)
+                ' The rows are in the table once Fill returns, so the connection is closed here,
+                ' also when the query fails.
+                Try
+                    mdb_ds.Fill(mdb_dt)
+                Finally
+                    mdb_conn.Close()
+                End Try
 
                 ' No rows and a NULL in the first cell both give "". Only the first column of the
                 ' first row is read.
@@ -161,7 +167,11 @@ Module DBFunctions
                 mdb_ds.SelectCommand.CommandType = CommandType.Text
                 Dim mdb_dt As New DataTable("dtTable00")
                 mdb_ds.SelectCommand.CommandTimeout = 0
-                mdb_ds.Fill(mdb_dt)
+                Try
+                    mdb_ds.Fill(mdb_dt)
+                Finally
+                    mdb_conn.Close()
+                End Try
 
                 If mdb_dt.Rows.Count <= 0 Then Return ""
                 If IsDBNull(mdb_dt.Rows(0).Item(0)) Then Return ""
@@ -185,7 +195,11 @@ Module DBFunctions
                 mdb_ds.SelectCommand.CommandType = CommandType.Text
                 Dim mdb_dt As New DataTable("dtTable00")
                 mdb_ds.SelectCommand.CommandTimeout = 0
-                mdb_ds.Fill(mdb_dt)
+                Try
+                    mdb_ds.Fill(mdb_dt)
+                Finally
+                    mdb_conn.Close()
+                End Try
 
                 If mdb_dt.Rows.Count <= 0 Then Return ""
                 If IsDBNull(mdb_dt.Rows(0).Item(0)) Then Return ""
@@ -237,12 +251,16 @@ Module DBFunctions
 
                     ' Only text that begins with SELECT, after upper-casing and with no leading
                     ' blank, is run. Anything else, such as " SELECT" or a WITH query, returns the
-                    ' empty table with sDBFErr still 0.
-                    If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
-                        mdb_ds.SelectCommand.CommandTimeout = 0
-                        mdb_ds.Fill(m_dt)
-                    End If
-                    mdb_conn.Close()
+                    ' empty table with sDBFErr still 0. The connection is closed also when the
+                    ' query fails.
+                    Try
+                        If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
+                            mdb_ds.SelectCommand.CommandTimeout = 0
+                            mdb_ds.Fill(m_dt)
+                        End If
+                    Finally
+                        mdb_conn.Close()
+                    End Try
                 End If
 
             ElseIf conn_type = "MYSQL" Then
@@ -260,11 +278,14 @@ Module DBFunctions
                     Dim mdb_ds As New MySqlDataAdapter(m_query, mdb_conn)
                     mdb_ds.SelectCommand.CommandType = CommandType.Text
 
-                    If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
-                        mdb_ds.SelectCommand.CommandTimeout = 0
-                        mdb_ds.Fill(m_dt)
-                    End If
-                    mdb_conn.Close()
+                    Try
+                        If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
+                            mdb_ds.SelectCommand.CommandTimeout = 0
+                            mdb_ds.Fill(m_dt)
+                        End If
+                    Finally
+                        mdb_conn.Close()
+                    End Try
                 End If
             Else
                 '   Connection Parameters
@@ -281,11 +302,14 @@ Module DBFunctions
                     Dim mdb_ds As New SqlClient.SqlDataAdapter(m_query, mdb_conn)
                     mdb_ds.SelectCommand.CommandType = CommandType.Text
 
-                    If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
-                        mdb_ds.SelectCommand.CommandTimeout = 0
-                        mdb_ds.Fill(m_dt)
-                    End If
-                    mdb_conn.Close()
+                    Try
+                        If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
+                            mdb_ds.SelectCommand.CommandTimeout = 0
+                            mdb_ds.Fill(m_dt)
+                        End If
+                    Finally
+                        mdb_conn.Close()
+                    End Try
                 End If
             End If
         End If
@@ -339,11 +363,14 @@ Module DBFunctions
                     Dim mdb_ds As New OleDb.OleDbDataAdapter(m_query, mdb_conn)
                     mdb_ds.SelectCommand.CommandType = CommandType.Text
 
-                    If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
-                        mdb_ds.SelectCommand.CommandTimeout = 0
-                        mdb_ds.Fill(m_dt)
-                    End If
-                    mdb_conn.Close()
+                    Try
+                        If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
+                            mdb_ds.SelectCommand.CommandTimeout = 0
+                            mdb_ds.Fill(m_dt)
+                        End If
+                    Finally
+                        mdb_conn.Close()
+                    End Try
                 End If
 
             ElseIf conn_type = "MYSQL" Then
@@ -361,11 +388,14 @@ Module DBFunctions
                     Dim mdb_ds As New MySqlDataAdapter(m_query, mdb_conn)
                     mdb_ds.SelectCommand.CommandType = CommandType.Text
 
-                    If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
-                        mdb_ds.SelectCommand.CommandTimeout = 0
-                        mdb_ds.Fill(m_dt)
-                    End If
-                    mdb_conn.Close()
+                    Try
+                        If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
+                            mdb_ds.SelectCommand.CommandTimeout = 0
+                            mdb_ds.Fill(m_dt)
+                        End If
+                    Finally
+                        mdb_conn.Close()
+                    End Try
                 End If
             Else
                 '   Connection Parameters
@@ -382,11 +412,14 @@ Module DBFunctions
                     Dim mdb_ds As New SqlClient.SqlDataAdapter(m_query, mdb_conn)
                     mdb_ds.SelectCommand.CommandType = CommandType.Text
 
-                    If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
-                        mdb_ds.SelectCommand.CommandTimeout = 0
-                        mdb_ds.Fill(m_dt)
-                    End If
-                    mdb_conn.Close()
+                    Try
+                        If Len(m_query) >= 6 And Left(m_query.toupper, 6) = "SELECT" Then
+                            mdb_ds.SelectCommand.CommandTimeout = 0
+                            mdb_ds.Fill(m_dt)
+                        End If
+                    Finally
+                        mdb_conn.Close()
+                    End Try
                 End If
             End If
         End If
@@ -771,26 +804,26 @@ Module DBFunctions
             ' and including its first semicolon. Example: "Provider=SQLOLEDB.1;Data Source=srv;"
             ' becomes "Data Source=srv;".
             If dsnCompStr.StartsWith("Provider") Then dsnCompStr = dsnCompStr.Substring(dsnCompStr.IndexOf(";") + 1)
-            ' Carriage returns and form feeds are removed here. Line feeds are not, and Trim
-            ' removes only spaces.
+            ' Carriage returns, line feeds and form feeds are removed here, and Trim removes spaces.
             If dsnCompStr.Contains(vbCr) Then dsnCompStr = Trim(Replace(dsnCompStr, vbCr, ""))
+            If dsnCompStr.Contains(vbLf) Then dsnCompStr = Trim(Replace(dsnCompStr, vbLf, ""))
             If dsnCompStr.Contains(vbFormFeed) Then dsnCompStr = Trim(Replace(dsnCompStr, vbFormFeed, ""))
             dsnCompStr = Trim(dsnCompStr)
 
             If dsnCompStr.Contains("User ID") Then
-                ' 8 is the length of "User ID=". The value runs to the next semicolon, so "User
-                ' ID=app;Password=x;" gives "app".
+                ' 8 is the length of "User ID=". The value runs to the next semicolon or the end,
+                ' so "User ID=app;Password=x;" gives "app".
                 sServerUid = dsnCompStr.Substring(dsnCompStr.IndexOf("User ID=") + 8)
-                sServerUid = sServerUid.Substring(0, sServerUid.IndexOf(";"))
+                sServerUid = Split(sServerUid, ";")(0)
             End If
             ' A login of "sa" is stored here as "dbo". The connection string in dsnCompStr keeps
             ' the original value.
             If sServerUid = "sa" Then sServerUid = "dbo"
 
             If dsnCompStr.Contains("Password") Then
-                ' 9 is the length of "Password=". The value runs to the next semicolon.
+                ' 9 is the length of "Password=". The value runs to the next semicolon or the end.
                 sServerPwd = dsnCompStr.Substring(dsnCompStr.IndexOf("Password=") + 9)
-                sServerPwd = sServerPwd.Substring(0, sServerPwd.IndexOf(";"))
+                sServerPwd = Split(sServerPwd, ";")(0)
             End If
 
             ' Get_DSName and Get_DBName return sDBFErrMsg. It holds the server or database name on
