@@ -92,11 +92,15 @@ Public Class FindWind
                         TextBox2.Text = .Rows(e.RowIndex).Cells(1).Value
                     End If
                 End If
+                ' Showing the description requeries with auto refresh on, and the first row found
+                ' then takes TextBox2, so the chosen row's value is put back.
+                Dim mRetuText As String = TextBox2.Text
                 If IsDBNull(.Rows(e.RowIndex).Cells(1).Value) Then
                     TextBox1.Text = ""
                 Else
                     TextBox1.Text = .Rows(e.RowIndex).Cells(1).Value
                 End If
+                TextBox2.Text = mRetuText
             End With
         End If
         sHelpSele = True
@@ -187,17 +191,18 @@ Public Class FindWind
     Private Sub TextBox1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
 
 
+        ' The query follows the text either way; with auto refresh off, Find Now reads it.
+        If Len(Trim(TextBox1.Text)) <= 0 Then
+            sHelpCond2 = ""
+        Else
+            sHelpCond2 = " and (" & sHelpColName & " like " & "'%" & Replace(Replace(Trim(TextBox1.Text), "\", "\\"), "'", "''") & "%') "
+        End If
+        sHelpRSet = sHelpQuery
+        If Not (Len(Trim(sHelpCond1)) = 0) Or Not (Len(Trim(sHelpCond2)) = 0) Then
+            sHelpRSet = sHelpRSet & " where " & IIf(Len(Trim(sHelpCond1)) = 0, "1=1", sHelpCond1) & " " & sHelpCond2
+        End If
+        sHelpRSet = sHelpRSet & " " & sHelpQuery2 & " order by " & sHelpOrder
         If AutoRefresh.Checked = True Then
-            If Len(Trim(TextBox1.Text)) <= 0 Then
-                sHelpCond2 = ""
-            Else
-                sHelpCond2 = " and (" & sHelpColName & " like " & "'%" & Replace(Replace(Trim(TextBox1.Text), "\", "\\"), "'", "''") & "%') "
-            End If
-            sHelpRSet = sHelpQuery
-            If Not (Len(Trim(sHelpCond1)) = 0) Or Not (Len(Trim(sHelpCond2)) = 0) Then
-                sHelpRSet = sHelpRSet & " where " & sHelpCond1 & " " & sHelpCond2
-            End If
-            sHelpRSet = sHelpRSet & " " & sHelpQuery2 & " order by " & sHelpOrder
             dtFindHelpData = New DataTable("HelpData")
 
             dtFindHelpData = getdata(dsnCompType, dsnCompStr, sHelpRSet)
