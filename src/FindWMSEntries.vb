@@ -107,7 +107,7 @@ Public Class FindWMSEntries
         Find_Now()
     End Sub
     Private Sub FindGrid_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles FindGrid.CellDoubleClick
-        If FindGrid.Rows.Count > 0 Then
+        If FindGrid.Rows.Count > 0 And e.RowIndex >= 0 Then ' a column header has row index -1
             Dim mtext As String = ""
             With FindGrid
                 sFindVochType = vochtype.Text

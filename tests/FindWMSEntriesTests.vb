@@ -54,4 +54,16 @@ Public Class FindWMSEntriesTests
         WhileShown(Sub() f.ShowDialog(), Sub() seen = Found(f))
         Assert.Equal({"SI-001/1", "SI-001/2"}, seen)
     End Sub
+
+    <Fact>
+    Sub Double_click_on_a_column_header_returns_no_voucher()
+        sUserType = "A" : sTopFindNumbers = " top 100 "
+        Dim f As New FindWMSEntries
+        f.vochtype.Text = "SI" : f.brancode.Text = "1"
+        ' Mono's grid fails on a header before raising the event; the handler gets what .NET's grid sends.
+        Dim handler As Reflection.MethodInfo = f.GetType().GetMethod("FindGrid_CellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        WhileShown(Sub() f.ShowDialog(), Sub() handler.Invoke(f, {f.FindGrid, New DataGridViewCellEventArgs(0, -1)}))
+        Assert.False(sHelpSele)
+        Assert.Equal("", sFindVochNo)
+    End Sub
 End Class
