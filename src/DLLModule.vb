@@ -127,7 +127,7 @@ Module DLLModule
 
         sDtFormat = "dd/MM/yyyy"
         sDtFormatMMM = "dd/MMM/yyyy"
-        sDtFmtSaveTm = "yyyy/MM/dd hh:mm"
+        sDtFmtSaveTm = "yyyy/MM/dd HH:mm"
         sTimeFmt = "hh:mm"
         sDtFmtSave = "yyyy/MM/dd"
         sDtMask = "##/##/####"

@@ -35,6 +35,7 @@ Public Class DLLModuleTests
         Assert.Equal({"h1", "u1", "p1", "w1", "h2", "u2", "p2", "w2"},
                      {MFTP_HostName_Docs, MFTP_UserName_Docs, MFTP_Password_Docs, MWeb_URL_Docs, MFTP_HostName_items, MFTP_UserName_items, MFTP_Password_items, MWeb_URL_Items})
         Assert.Equal(Environment.CurrentDirectory & "\documents", sDocPath)
+        Assert.Equal("2026/01/01 15:30", Format(#1/1/2026 3:30:00 PM#, sDtFmtSaveTm))
     End Sub
 
     <Fact>
