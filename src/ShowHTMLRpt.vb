@@ -151,13 +151,14 @@ Public Class ShowHTMLRpt
         dialog.FileName = "PDFDocument.PDF"
 
         If dialog.ShowDialog() = DialogResult.OK Then
+            Dim fs As FileStream = Nothing
             Try
                 Me.Cursor = Cursors.WaitCursor
                 Dim stringBuilder As StringBuilder = New StringBuilder
                 Dim stringReader As StringReader = New StringReader(WebBrowser1.DocumentText.ToString)
                 Dim filename As String = dialog.FileName
                 Dim stringWriter As StringWriter = New StringWriter
-                Dim fs As FileStream = New FileStream(filename, FileMode.Create)
+                fs = New FileStream(filename, FileMode.Create)
                 ' A4 with margins in points: left 10, right 10, top 100, bottom 0.
                 Dim pdfDoc As Document = New Document(PageSize.A4, 10, 10, 100, 0)
                 Dim htmlparser As HTMLWorker = New HTMLWorker(pdfDoc)
@@ -177,6 +178,8 @@ Public Class ShowHTMLRpt
                     MsgBox("File Creation Error!")
                 End If
             Catch ex As Exception
+                ' A failure before pdfDoc.Close leaves the file open, so it is closed here.
+                If fs IsNot Nothing Then fs.Close()
                 Me.Cursor = Cursors.Default
                 MsgBox(ex.ToString)
             End Try

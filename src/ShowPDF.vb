@@ -148,6 +148,7 @@ Public Class ShowPDF
 
         If SaveFileDialog.ShowDialog() = DialogResult.OK Then
 
+            Dim fs As System.IO.FileStream = Nothing
             Try
                 Me.Cursor = Cursors.WaitCursor
 
@@ -158,7 +159,7 @@ Public Class ShowPDF
                 Dim sNewFileName As String = SaveFileDialog.FileName
                 Dim html As New System.IO.StringWriter()
                 ' FileMode.Create replaces any existing file the user picked.
-                Dim fs As New System.IO.FileStream(sNewFileName, IO.FileMode.Create)
+                fs = New System.IO.FileStream(sNewFileName, IO.FileMode.Create)
 
                 ' A4 page with left and right margins of 10 points, a top margin of 100 and no
                 ' bottom margin.
@@ -179,6 +180,8 @@ Public Class ShowPDF
                     MsgBox("File Creation Error!")
                 End If
             Catch ex As Exception
+                ' A failure before doc.Close leaves the file open, so it is closed here.
+                If fs IsNot Nothing Then fs.Close()
                 Me.Cursor = Cursors.Default
                 MsgBox(ex.ToString)
             End Try
