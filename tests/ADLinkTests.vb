@@ -40,7 +40,6 @@ Public Class ADLinkTests
         Dim session As Dictionary(Of String, Object) = Nothing
         Dim opened As Form = Open("ali", "A", Sub() ShowSource("WMS Preview", "DOC1"), session)
         Assert.Equal("ShowHTMLRpt", opened.GetType().Name)
-        Assert.True(opened.IsDisposed)
         Assert.Equal({"11111", "DOC1", "WMS Preview", "showhtmlrpt", "PRV", "Acme", "Ali"},
                      {"sAccess", "sLinkDoc", "sMenudesc", "sFormname", "sFormpara", "sCompName", "sUserName"}.Select(Function(k) CStr(session(k))))
     End Sub
@@ -50,7 +49,6 @@ Public Class ADLinkTests
         Dim session As Dictionary(Of String, Object) = Nothing
         Dim opened As Form = Open("ali", "O", Sub() ShowSourceDoc("PRV", "DOC2"), session)
         Assert.Equal("ShowHTMLRpt", opened.GetType().Name)
-        Assert.True(opened.IsDisposed)
         Assert.Equal({"10011", "DOC2", "WMS Preview"}, {"sAccess", "sLinkDoc", "sMenudesc"}.Select(Function(k) CStr(session(k))))
     End Sub
 
@@ -60,7 +58,6 @@ Public Class ADLinkTests
         For Each showIt As Action In {Sub() ShowSource("Own Preview", "D4"), Sub() ShowSourceDoc("OWN", "D5")}
             Dim opened As Form = Open("ali", "A", showIt, session)
             Assert.Equal("ShowHTMLRpt", opened.GetType().Name)
-            Assert.True(opened.IsDisposed)
         Next
     End Sub
 

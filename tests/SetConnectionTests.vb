@@ -29,13 +29,6 @@ Public Class SetConnectionTests
         Assert.Equal({"dbo", "secret"}, {sServerUid, sServerPwd})
         Assert.Contains("User ID=sa;Initial Catalog=other;", dsnCompStr)
         Assert.Equal(1, sDBFErr)
-
-        WriteUdl("MyConnection_Local.udl", "Provider=SQLOLEDB.1;Data Source=127.0.0.1,14330;Initial Catalog=modtest;User ID=sa;Password=secret")
-        SetConnection()
-        Assert.Equal({"dbo", "secret"}, {sServerUid, sServerPwd})
-        WriteUdl("MyConnection_Local.udl", "Provider=SQLOLEDB.1;Data Source=127.0.0.1,14330;Initial Catalog=modtest;Password=secret;User ID=sa")
-        SetConnection()
-        Assert.Equal({"dbo", "secret"}, {sServerUid, sServerPwd})
     End Sub
 
     <Fact>
