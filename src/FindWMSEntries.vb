@@ -27,14 +27,14 @@ Public Class FindWMSEntries
                 Return MyBase.ProcessCmdKey(msg, keyData)
         End Select
     End Function
-    Private Sub GLTranlist_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub FindWMSEntries_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         '
         AutoRefresh.Checked = sFindAutoRefr
         If AutoRefresh.Checked Then
             Find_Now()
         End If
     End Sub
-    Private Sub GLTranlist_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub FindWMSEntries_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Me.Cursor = Cursors.Default
     End Sub
     Private Sub Find_Now()

@@ -10,7 +10,7 @@ Public Class FindWind
     Dim colwidth As Integer
     Dim mTopFindSw As Integer = 0
 
-    Private Sub frmFindWind_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub FindWind_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         helpacti = 0
         sHelpSele = False
         Me.Text = sHelpCapt
@@ -49,7 +49,7 @@ Public Class FindWind
         End With
 
     End Sub
-    Private Sub frmFindWind_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub FindWind_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         TextBox1.Focus()
     End Sub
     Private Sub SetupGridView()
@@ -154,7 +154,7 @@ Public Class FindWind
     End Sub
 
 
-    Private Sub cmdext_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCan.Click
+    Private Sub cmdCan_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCan.Click
         sHelpSele = False
         sHelpText = ""
         Me.Close()
@@ -174,7 +174,7 @@ Public Class FindWind
 
         End If
     End Sub
-    Private Sub frmFindWind_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FindWind_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Enter Then
             sHelpSele = True
             sHelpText = TextBox2.Text

@@ -48,7 +48,7 @@ Public Class ShowHTMLRpt
     Private Sub ShowHTMLRpt_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
     End Sub
 
-    Private Sub ShowReport_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub ShowHTMLRpt_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         ' restore default cursor 
         Cursor = System.Windows.Forms.Cursors.Default
     End Sub
