@@ -64,7 +64,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
                 ' Close is reached whether or not Open succeeded. The connection is opened only to
                 ' test it.
@@ -76,7 +76,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
                 mdb_conn.Close()
             Else
@@ -85,7 +85,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
                 mdb_conn.Close()
             End If
@@ -121,7 +121,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 ' On a failed open the exception text is returned as if it were the field value.
@@ -157,7 +157,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr > 0 Then Return sDBFErrMsg
@@ -185,7 +185,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr > 0 Then Return sDBFErrMsg
@@ -241,7 +241,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -270,7 +270,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -294,7 +294,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -338,7 +338,7 @@ Module DBFunctions
         Dim sDtCol As New DataColumn()
         With sDtCol
             .Caption = "SNo" : .ColumnName = "RowId"
-            .DataType = System.Type.GetType("System.Double")
+            .DataType = GetType(Double)
             .AutoIncrement = True : .AutoIncrementStep = 1
             .AutoIncrementSeed = 1
         End With : m_dt.Columns.Add(sDtCol)
@@ -355,7 +355,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -380,7 +380,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -404,7 +404,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -454,7 +454,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -468,7 +468,7 @@ Module DBFunctions
                     Catch ex As Exception
                         ' A failed statement sets only the message and leaves sDBFErr at 0, so the
                         ' returned string is the only sign of failure. Success returns "".
-                        sDBFErrMsg = ex.Message.ToString
+                        sDBFErrMsg = ex.Message
                     End Try
                     mdb_conn.Close()
                 End If
@@ -480,7 +480,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -492,7 +492,7 @@ Module DBFunctions
                     Try
                         MDBCmd.ExecuteNonQuery()
                     Catch ex As Exception
-                        sDBFErrMsg = ex.Message.ToString
+                        sDBFErrMsg = ex.Message
                     End Try
                     mdb_conn.Close()
                 End If
@@ -503,7 +503,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -515,7 +515,7 @@ Module DBFunctions
                     Try
                         MDBCmd.ExecuteNonQuery()
                     Catch ex As Exception
-                        sDBFErrMsg = ex.Message.ToString
+                        sDBFErrMsg = ex.Message
                     End Try
                     mdb_conn.Close()
                 End If
@@ -556,7 +556,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -574,7 +574,7 @@ Module DBFunctions
                     Try
                         mdb_dr = mdb_cmd.ExecuteReader()
                     Catch ex As Exception
-                        sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                        sDBFErr = 1 : sDBFErrMsg = ex.Message
                     End Try
                     If Len(Trim(sDBFErrMsg)) <= 0 Then
                         ' One row is enough, and the reader is not read past it.
@@ -592,7 +592,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -607,7 +607,7 @@ Module DBFunctions
                     Try
                         mdb_dr = mdb_cmd.ExecuteReader()
                     Catch ex As Exception
-                        sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                        sDBFErr = 1 : sDBFErrMsg = ex.Message
                     End Try
                     If Len(Trim(sDBFErrMsg)) <= 0 Then
                         If mdb_dr.Read() Then
@@ -624,7 +624,7 @@ Module DBFunctions
                 Try
                     mdb_conn.Open()
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 If sDBFErr <= 0 Then
@@ -639,7 +639,7 @@ Module DBFunctions
                     Try
                         mdb_dr = mdb_cmd.ExecuteReader()
                     Catch ex As Exception
-                        sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                        sDBFErr = 1 : sDBFErrMsg = ex.Message
                     End Try
                     If Len(Trim(sDBFErrMsg)) <= 0 Then
                         If mdb_dr.Read() Then
@@ -652,7 +652,6 @@ Module DBFunctions
             End If
         End If
 
-        check_tranexist = check_tranexist
     End Function
 
 
@@ -679,9 +678,9 @@ Module DBFunctions
                     mdb_conn.Open()
                     ' On success the data source name is returned through sDBFErrMsg while sDBFErr
                     ' stays 0.
-                    sDBFErrMsg = mdb_conn.DataSource.ToString
+                    sDBFErrMsg = mdb_conn.DataSource
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 mdb_conn.Close()
@@ -691,9 +690,9 @@ Module DBFunctions
                 mdb_conn.ConnectionString = conn_str
                 Try
                     mdb_conn.Open()
-                    sDBFErrMsg = mdb_conn.DataSource.ToString
+                    sDBFErrMsg = mdb_conn.DataSource
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 mdb_conn.Close()
@@ -702,9 +701,9 @@ Module DBFunctions
                 mdb_conn.ConnectionString = conn_str
                 Try
                     mdb_conn.Open()
-                    sDBFErrMsg = mdb_conn.DataSource.ToString
+                    sDBFErrMsg = mdb_conn.DataSource
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
 
                 mdb_conn.Close()
@@ -739,9 +738,9 @@ Module DBFunctions
                     mdb_conn.Open()
                     ' Same convention as Get_DSName: database name on success, exception text on
                     ' failure.
-                    sDBFErrMsg = mdb_conn.Database.ToString
+                    sDBFErrMsg = mdb_conn.Database
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
                 mdb_conn.Close()
 
@@ -750,9 +749,9 @@ Module DBFunctions
                 mdb_conn.ConnectionString = conn_str
                 Try
                     mdb_conn.Open()
-                    sDBFErrMsg = mdb_conn.Database.ToString
+                    sDBFErrMsg = mdb_conn.Database
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
                 mdb_conn.Close()
             Else
@@ -760,9 +759,9 @@ Module DBFunctions
                 mdb_conn.ConnectionString = conn_str
                 Try
                     mdb_conn.Open()
-                    sDBFErrMsg = mdb_conn.Database.ToString
+                    sDBFErrMsg = mdb_conn.Database
                 Catch ex As Exception
-                    sDBFErr = 1 : sDBFErrMsg = ex.Message.ToString
+                    sDBFErr = 1 : sDBFErrMsg = ex.Message
                 End Try
                 mdb_conn.Close()
             End If

@@ -10,7 +10,7 @@ Public Class FindWMSEntries
         Dim KeyCode As Keys = CType(msg.WParam.ToInt32(), Keys)
         Select Case KeyCode
             Case Keys.Return
-                Dim mCtrlType As String = Me.ActiveControl.GetType().Name.Trim().ToString().ToUpper()
+                Dim mCtrlType As String = Me.ActiveControl.GetType().Name.Trim().ToUpper()
                 If mCtrlType = "TextBox".ToUpper() Then
                     SendKeys.Send("{tab}")
                     Return True
@@ -70,8 +70,7 @@ Public Class FindWMSEntries
 
         If Not sUserType = "A" And Not sUserType = "S" Then 'if not admin or supervisor
             If Not sReportLimitDays = 0 Then
-                dtmCalc = Now
-                dtmCalc = dtmCalc.AddDays(-sReportLimitDays)
+                dtmCalc = Now.AddDays(-sReportLimitDays)
                 mFindQuery += "and convert(varchar(8),a.vochdate,112)>='" & Format(dtmCalc, sdtqueryiso) & "' "
             End If
         End If
@@ -99,7 +98,6 @@ Public Class FindWMSEntries
             mFindQuery = Trim(Replace(mFindQuery, "select ", "select " & mTopFindNumbers) & " ")
         End If
 
-        dtFindHelpData = New DataTable("FindHelpData")
         dtFindHelpData = getdata(dsnCompType, dsnCompStr, mFindQuery)
         FindGrid.DataSource = dtFindHelpData.DefaultView
     End Sub
@@ -108,7 +106,6 @@ Public Class FindWMSEntries
     End Sub
     Private Sub FindGrid_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles FindGrid.CellDoubleClick
         If FindGrid.Rows.Count > 0 And e.RowIndex >= 0 Then ' a column header has row index -1
-            Dim mtext As String = ""
             With FindGrid
                 sFindVochType = vochtype.Text
                 sFindVochNo = CStr(.Rows(e.RowIndex).Cells(0).Value)

@@ -20,8 +20,6 @@ Public Class FindWind
     End Sub
 
     Private Sub Find_Now()
-        dtFindHelpData = New DataTable("HelpData")
-
         dtFindHelpData = getdata(dsnCompType, dsnCompStr, sHelpRSet)
         DataGridView1.DataSource = dtFindHelpData.DefaultView
 
@@ -203,8 +201,6 @@ Public Class FindWind
         End If
         sHelpRSet = sHelpRSet & " " & sHelpQuery2 & " order by " & sHelpOrder
         If AutoRefresh.Checked = True Then
-            dtFindHelpData = New DataTable("HelpData")
-
             dtFindHelpData = getdata(dsnCompType, dsnCompStr, sHelpRSet)
 
             DataGridView1.DataSource = dtFindHelpData.DefaultView

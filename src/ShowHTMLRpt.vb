@@ -30,7 +30,7 @@ Public Class ShowHTMLRpt
             Case Keys.Enter
                 ' Matches the exact runtime class name, so subclasses such as MaskedTextBox or
                 ' RichTextBox keep normal Enter handling.
-                Select Case Me.ActiveControl.GetType().Name.Trim().ToString().ToUpper()
+                Select Case Me.ActiveControl.GetType().Name.Trim().ToUpper()
                     Case "TextBox".ToUpper        '"TEXTBOX"
                         SendKeys.Send("{tab}")
                         Return True
@@ -154,11 +154,8 @@ Public Class ShowHTMLRpt
             Dim fs As FileStream = Nothing
             Try
                 Me.Cursor = Cursors.WaitCursor
-                Dim stringBuilder As StringBuilder = New StringBuilder
-                Dim stringReader As StringReader = New StringReader(WebBrowser1.DocumentText.ToString)
-                Dim filename As String = dialog.FileName
-                Dim stringWriter As StringWriter = New StringWriter
-                fs = New FileStream(filename, FileMode.Create)
+                Dim stringReader As StringReader = New StringReader(WebBrowser1.DocumentText)
+                fs = New FileStream(dialog.FileName, FileMode.Create)
                 ' A4 with margins in points: left 10, right 10, top 100, bottom 0.
                 Dim pdfDoc As Document = New Document(PageSize.A4, 10, 10, 100, 0)
                 Dim htmlparser As HTMLWorker = New HTMLWorker(pdfDoc)

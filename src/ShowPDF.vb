@@ -21,7 +21,7 @@ Public Class ShowPDF
             Case Keys.Enter
                 ' Only controls whose runtime type name is exactly TextBox or ComboBox get this.
                 ' Derived control types fall through to the default handling.
-                Select Case Me.ActiveControl.GetType.Name.Trim.ToString.ToUpper
+                Select Case Me.ActiveControl.GetType.Name.Trim.ToUpper
                     Case "TextBox".ToUpper
                         SendKeys.Send("{tab}")
                         Return True
@@ -152,14 +152,10 @@ Public Class ShowPDF
             Try
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim y As New System.Text.StringBuilder
+                Dim sr As New System.IO.StringReader(WebBrowser1.DocumentText)
 
-                Dim sr As New System.IO.StringReader(WebBrowser1.DocumentText.ToString)
-
-                Dim sNewFileName As String = SaveFileDialog.FileName
-                Dim html As New System.IO.StringWriter()
                 ' FileMode.Create replaces any existing file the user picked.
-                fs = New System.IO.FileStream(sNewFileName, IO.FileMode.Create)
+                fs = New System.IO.FileStream(SaveFileDialog.FileName, IO.FileMode.Create)
 
                 ' A4 page with left and right margins of 10 points, a top margin of 100 and no
                 ' bottom margin.
