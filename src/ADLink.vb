@@ -71,8 +71,8 @@ Module ADLink
             sAccess &= IIf(Val(dtLink.Rows(0)("AlowDel").ToString) >= 1, "1", "0")
             sAccess &= IIf(Val(dtLink.Rows(0)("AlowPrnt").ToString) >= 1, "1", "0")
             sAccess &= IIf(Val(dtLink.Rows(0)("AlowView").ToString) >= 1, "1", "0")
-            Dim xClass As Object = New Object
-            Dim xClsAs As Object
+            Dim linkedForm As Object
+            Dim pluginMainClass As Object
             mstrPass = ""
             ' The plug-in receives the same connection type and string this lookup used, plus the
             ' session and menu values.
@@ -104,35 +104,33 @@ Module ADLink
             End If
 
             If DLLExist = True Then
-                Dim xAs As System.Reflection.Assembly
-                Dim cName As Type
+                Dim pluginAssembly As System.Reflection.Assembly
+                Dim mainClassType As Type
 
-                xAs = System.Reflection.Assembly.LoadFrom(sStartupPath & "\components\" & sDLLName & ".dll")
+                pluginAssembly = System.Reflection.Assembly.LoadFrom(sStartupPath & "\components\" & sDLLName & ".dll")
 
                 ' Assembly.GetType here is case-sensitive, so the plug-in must declare the
                 ' upper-case name <DLLNAME>.MAINCLASS. If it is not found, CreateInstance receives
                 ' Nothing and throws.
-                cName = xAs.GetType(UCase(sDLLName & ".MainClass"))
-                xClsAs = Activator.CreateInstance(cName)
+                mainClassType = pluginAssembly.GetType(UCase(sDLLName & ".MainClass"))
+                pluginMainClass = Activator.CreateInstance(mainClassType)
 
                 ' Late-bound call. MainClass needs a callform method taking the context string,
                 ' and its result needs a ShowDialog method. The dialog blocks until it is closed,
                 ' then the form is disposed.
-                xClass = xClsAs.callform(mstrPass)
-                xClass.Showdialog()
-                xClass.Dispose()
+                linkedForm = pluginMainClass.callform(mstrPass)
+                linkedForm.ShowDialog()
+                linkedForm.Dispose()
             Else
                 If FrmExist = True Then
-                    Dim xFormName As String = sFormname
-                    Dim cname As String = Application.ProductName & "." & xFormName
+                    Dim cname As String = Application.ProductName & "." & sFormname
                     ' Resolves <ProductName>.<formname> ignoring case, and throws if no such type
                     ' exists.
-                    Dim newass As Type = Type.GetType(cname, True, True)
+                    Dim formType As Type = Type.GetType(cname, True, True)
 
-                    xClass = CType(Activator.CreateInstance(newass), Form)
-                    xClass.Showdialog()
-                    xClass.Dispose()
-                    On Error GoTo 0
+                    linkedForm = CType(Activator.CreateInstance(formType), Form)
+                    linkedForm.ShowDialog()
+                    linkedForm.Dispose()
                 End If
             End If
         End If
@@ -192,8 +190,8 @@ Module ADLink
             sAccess &= IIf(Val(dtLink.Rows(0)("AlowDel").ToString) >= 1, "1", "0")
             sAccess &= IIf(Val(dtLink.Rows(0)("AlowPrnt").ToString) >= 1, "1", "0")
             sAccess &= IIf(Val(dtLink.Rows(0)("AlowView").ToString) >= 1, "1", "0")
-            Dim xClass As Object = New Object
-            Dim xClsAs As Object
+            Dim linkedForm As Object
+            Dim pluginMainClass As Object
             mstrPass = ""
             mstrPass &= "<CTYPE>" & dsnCompType & "</CTYPE>"
             mstrPass &= "<CSTR>" & dsnCompStr & "</CSTR>"
@@ -219,27 +217,25 @@ Module ADLink
             End If
 
             If DLLExist = True Then
-                Dim xAs As System.Reflection.Assembly
-                Dim cName As Type
+                Dim pluginAssembly As System.Reflection.Assembly
+                Dim mainClassType As Type
 
-                xAs = System.Reflection.Assembly.LoadFrom(sStartupPath & "\components\" & sDLLName & ".dll")
+                pluginAssembly = System.Reflection.Assembly.LoadFrom(sStartupPath & "\components\" & sDLLName & ".dll")
 
-                cName = xAs.GetType(UCase(sDLLName & ".MainClass"))
-                xClsAs = Activator.CreateInstance(cName)
+                mainClassType = pluginAssembly.GetType(UCase(sDLLName & ".MainClass"))
+                pluginMainClass = Activator.CreateInstance(mainClassType)
 
-                xClass = xClsAs.callform(mstrPass)
-                xClass.Showdialog()
-                xClass.Dispose()
+                linkedForm = pluginMainClass.callform(mstrPass)
+                linkedForm.ShowDialog()
+                linkedForm.Dispose()
             Else
                 If FrmExist = True Then
-                    Dim xFormName As String = sFormname
-                    Dim cname As String = Application.ProductName & "." & xFormName
-                    Dim newass As Type = Type.GetType(cname, True, True)
+                    Dim cname As String = Application.ProductName & "." & sFormname
+                    Dim formType As Type = Type.GetType(cname, True, True)
 
-                    xClass = CType(Activator.CreateInstance(newass), Form)
-                    xClass.Showdialog()
-                    xClass.Dispose()
-                    On Error GoTo 0
+                    linkedForm = CType(Activator.CreateInstance(formType), Form)
+                    linkedForm.ShowDialog()
+                    linkedForm.Dispose()
                 End If
             End If
         End If

@@ -6,7 +6,7 @@ Public Class MAINCLASS
         Para2Var(s_formtag)
         InitSetup()
         ' Resolves <RootNamespace>.<formname> ignoring case, and throws if no such form exists.
-        Dim newass As Type = GetType(MAINCLASS).Assembly.GetType(GetType(MAINCLASS).Namespace & "." & sFormname, True, True)
-        Return CType(Activator.CreateInstance(newass), Form)
+        Dim formType As Type = GetType(MAINCLASS).Assembly.GetType(GetType(MAINCLASS).Namespace & "." & sFormname, True, True)
+        Return CType(Activator.CreateInstance(formType), Form)
     End Function
 End Class
