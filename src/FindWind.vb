@@ -1,7 +1,3 @@
-Imports Microsoft.VisualBasic
-Imports System.Windows.Forms
-Imports System
-Imports MySql.Data.MySqlClient
 Public Class FindWind
 
     Dim mQuery As String

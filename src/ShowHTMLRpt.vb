@@ -1,11 +1,6 @@
-Imports System
-Imports System.Windows.Forms
-Imports iTextSharp
 Imports System.IO
-Imports System.Text
 Imports iTextSharp.text.html.simpleparser
 Imports iTextSharp.text.pdf
-Imports System.Drawing.Printing
 Imports iTextSharp.text
 
 ''' <summary>

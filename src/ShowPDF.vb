@@ -1,7 +1,5 @@
-Imports iTextSharp
 Imports iTextSharp.text
 Imports iTextSharp.text.pdf
-Imports iTextSharp.text.html
 Imports iTextSharp.text.html.simpleparser
 
 
