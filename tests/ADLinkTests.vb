@@ -1,4 +1,4 @@
-''' <summary>Jobs 6 and 7: a linked screen of a plug-in in components\, opened by menu name or document type.</summary>
+''' <summary>A linked screen of a plug-in in components\, opened by menu name or document type.</summary>
 Public Class ADLinkTests
     Implements IDisposable
     Private ReadOnly startup As String = Path.Combine(Path.GetTempPath(), "adlink" & Guid.NewGuid().ToString("N"))

@@ -1,4 +1,4 @@
-''' <summary>Job 3 (type MYSQL, on MariaDB) and job 4 (any other type, SqlClient on the stand-in).</summary>
+''' <summary>The database functions: type MYSQL on MariaDB, and any other type through SqlClient on the stand-in.</summary>
 Public Class DBFunctionsTests
 
     Private Function RefusedConn(ByVal conn_type As String) As String

@@ -1,4 +1,4 @@
-''' <summary>Jobs 1 and 2: the session read from the host's context string, then loaded.</summary>
+''' <summary>The session read from the host's context string, then loaded.</summary>
 Public Class DLLModuleTests
     Friend Shared ReadOnly SessionRows As String() = {
         "insert into adcompany values ('C1','ID1',' Acme ')",

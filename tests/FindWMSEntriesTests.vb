@@ -1,4 +1,4 @@
-''' <summary>Job 9: the WMS entry search, through the SQL Server stand-in.</summary>
+''' <summary>The WMS entry search, through the SQL Server stand-in.</summary>
 Public Class FindWMSEntriesTests
     Sub New()
         Dim recent As String = Format(Today.AddDays(-5), "yyyy-MM-dd"), older As String = Format(Today.AddDays(-10), "yyyy-MM-dd")

@@ -1,4 +1,4 @@
-''' <summary>Job 8: the search window, set up and read back as a caller does.</summary>
+''' <summary>The search window, set up and read back as a caller does.</summary>
 Public Class FindWindTests
     Sub New()
         Reset("insert into adbranches values ('1','Main'),('2','North'),('3','O''Brien')")

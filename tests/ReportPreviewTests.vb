@@ -1,4 +1,4 @@
-''' <summary>Jobs 10 and 11: the report previews' exports, with the browser engine stand-in.</summary>
+''' <summary>The report previews' exports, with the browser engine stand-in.</summary>
 Public Class ReportPreviewTests
     Private Const Report As String = "<html><body><table><tr><td>SI-001</td><td>North</td></tr><tr><td>SI-002</td><td>South</td></tr></table></body></html>"
     Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "report" & Guid.NewGuid().ToString("N"))).FullName

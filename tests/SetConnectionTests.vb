@@ -1,4 +1,4 @@
-''' <summary>Job 5: the connection file in the startup folder.</summary>
+''' <summary>The connection file in the startup folder.</summary>
 Public Class SetConnectionTests
     Private ReadOnly startup As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "udl" & Guid.NewGuid().ToString("N"))).FullName
 
